@@ -64,7 +64,7 @@ Public Class FrmFrameWork
         m_gfx = Nothing
     End Sub
 
-    Private Sub Form_QueryUnload(ByVal Cancel As Integer, ByVal UnloadMode As Integer)
+    Private Sub Form_QueryUnload(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         MainLoop = False
     End Sub
 
@@ -100,13 +100,5 @@ Public Class FrmFrameWork
         If m_Input.Key_Press() = Key_Const.DIK_RIGHT Then
             oTileMap.CamaraX = oTileMap.CamaraX + 1
         End If
-    End Sub
-
-    ''' <summary>
-    ''' Shown before the loop, since DrawLoop never returns control to this handler.
-    ''' </summary>
-    Private Sub FrmFrameWork_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Me.Show()
-        Call DrawLoop("test4.dtm")
     End Sub
 End Class
