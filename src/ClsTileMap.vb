@@ -208,7 +208,7 @@ Public Class ClsTileMap
                     End If
                     If InStr(Identificador, "[obj_") Then
                         Bloque = "obj"
-                        Z = CInt(Mid(Identificador, 6, Len(Identificador) + 1 - InStr(Identificador, "]")))
+                        Z = CInt(Mid(Identificador, 6, InStr(Identificador, "]") - 6))
                         ReDim Preserve oAnim(Z)
                         ConAnimacion = True
                     End If
@@ -218,7 +218,7 @@ Public Class ClsTileMap
                         ' grids are allocated in order of appearance. Layers must be numbered 0,
                         ' 1, 2... in file order, and each [map_N] must come after its [layer_N].
                         ' [tileset] must come before them, because its map size sets the grid.
-                        Capa = CInt(Mid(Identificador, 8, Len(Identificador) + 1 - InStr(Identificador, "]")))
+                        Capa = CInt(Mid(Identificador, 8, InStr(Identificador, "]") - 8))
                         contadorx = UBound(pLayers)
                         ReDim Preserve pLayers(contadorx + 1)
                         ' TileD is allocated for the old last slot, and a new empty slot is
@@ -228,7 +228,7 @@ Public Class ClsTileMap
                     End If
                     If InStr(Identificador, "[map_") Then
                         Bloque = "map"
-                        NumMapa = CInt(Mid(Identificador, 6, Len(Identificador) + 1 - InStr(Identificador, "]")))
+                        NumMapa = CInt(Mid(Identificador, 6, InStr(Identificador, "]") - 6))
                     End If
                     If InStr(Identificador, "[col]") Then
                         Bloque = "col"
@@ -310,7 +310,7 @@ Public Class ClsTileMap
                             If pos > 0 Then
                                 Select Case Trim(Mid(Identificador, 1, pos - 1))
                                     Case "imagen"
-                                        pLayers(Capa).img = Trim(Mid(Identificador, pos + 1, Len(Identificador) - pos))
+                                        pLayers(Capa).img = pImagenes(CInt(Trim(Mid(Identificador, pos + 1, Len(Identificador) - pos))))
                                     Case "zoom"
                                         pLayers(Capa).Zoom = Trim(Mid(Identificador, pos + 1, Len(Identificador) - pos))
                                     Case "deltax"

@@ -73,6 +73,19 @@ Public Class ClsTileMapTests
     End Sub
 
     <Fact>
+    Public Sub Cargar_lee_la_imagen_de_la_capa_y_secciones_de_dos_cifras()
+        Const Tileset As String = "[tileset]" & vbCrLf & "ancho=32" & vbCrLf & "alto=32" & vbCrLf &
+            "mapaancho=1" & vbCrLf & "mapaalto=1" & vbCrLf & "maxancho=8" & vbCrLf & "maxalto=2" & vbCrLf
+        ' Image 1 is the only one loaded, so its handle is 0
+        Dim oTileMap As ClsTileMap = NuevoMapa("[imagenes]" & vbCrLf & "1=.\tiles.png" & vbCrLf & Tileset &
+            "[layer_0]" & vbCrLf & "imagen=1" & vbCrLf & "zoom=1" & vbCrLf & "[map_0]" & vbCrLf & "{(1)}")
+        Call oTileMap.Draw()
+        oTileMap = NuevoMapa(Tileset & "[obj_10]" & vbCrLf & "col=1" & vbCrLf &
+            "[layer_0]" & vbCrLf & "zoom=1" & vbCrLf & "[map_0]" & vbCrLf & "{(10010)}")
+        Assert.Equal(1, oTileMap(EnumFlag.Colision, 0, 0, 0))
+    End Sub
+
+    <Fact>
     Public Sub La_camara_fuera_del_mapa_no_falla()
         Dim oTileMap As ClsTileMap = NuevoMapa(MapaPrueba)
         For Each Posicion As Integer In New Integer() {-5000, 5000}
