@@ -77,7 +77,7 @@ Public Class FrmFrameWork
         Call m_gfx.DRAW_Text(Impact, "FPS:" & m_gfx.Screen.RefreshRate & vbCrLf & _
                                 "Camara:" & oTileMap.CamaraX & "," & oTileMap.CamaraY & vbCrLf & _
                                 "Mouse:" & m_Input.Mouse.X & "," & m_Input.Mouse.Y & vbCrLf & _
-                                "Flag Colision:" & oTileMap.Flag_Screen(0, 1, m_Input.Mouse.X, m_Input.Mouse.Y), 10, 10)
+                                "Flag Colision:" & oTileMap.Flag_Screen(ClsTileMap.EnumFlag.Colision, 1, m_Input.Mouse.X, m_Input.Mouse.Y), 10, 10)
     End Sub
 
     ''' <summary>
