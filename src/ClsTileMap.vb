@@ -107,9 +107,9 @@ Public Class ClsTileMap
             ' flags at the tileset cell (X / PixWidth, Y / PixHeight). Animated tiles take the
             ' object's col instead.
             If pLayers(Layer).TileD(PosX, PosY).Height < 10000 Then
-                p = Int((2 ^ NumFlag)) And Int(pTileMap.col(CInt(pLayers(Layer).TileD(PosX, PosY).X / pTileMap.PixWidth), CInt(pLayers(Layer).TileD(PosX, PosY).Y / pTileMap.PixHeight)))
+                p = Int(2 ^ NumFlag) And pTileMap.col(CInt(pLayers(Layer).TileD(PosX, PosY).X / pTileMap.PixWidth), CInt(pLayers(Layer).TileD(PosX, PosY).Y / pTileMap.PixHeight))
             Else
-                p = Int((2 ^ NumFlag)) And Int(oAnim(pLayers(Layer).TileD(PosX, PosY).Height - 10000).col)
+                p = Int(2 ^ NumFlag) And oAnim(pLayers(Layer).TileD(PosX, PosY).Height - 10000).col
             End If
             ' An empty cell still has X and Y at 0, so the lines above read col(0, 0). This line
             ' must stay after them so that empty cells report no flags.
@@ -348,7 +348,7 @@ Public Class ClsTileMap
                                         ' 10000, so Height 10000 points at oAnim(0).
                                         If Valor >= 9999 Then Valor = Valor + 1
                                         If Valor >= 0 And Valor < 10000 Then
-                                            pLayers(NumMapa).TileD(contadory, contadorx).X = Int(Valor Mod pTileMap.MaxWidth) * pTileMap.PixWidth
+                                            pLayers(NumMapa).TileD(contadory, contadorx).X = (Valor Mod pTileMap.MaxWidth) * pTileMap.PixWidth
                                             pLayers(NumMapa).TileD(contadory, contadorx).Y = Int(Valor / pTileMap.MaxWidth) * pTileMap.PixHeight
                                             pLayers(NumMapa).TileD(contadory, contadorx).Width = pTileMap.PixWidth
                                             pLayers(NumMapa).TileD(contadory, contadorx).Height = pTileMap.PixHeight
